@@ -79,10 +79,11 @@ Namespace AxVIDEOCAPLib
                                     End Try
                                 End Function
                 ElseIf answer.ContentType.StartsWith("image/jpeg") Then
-                    answer.Close()
+                    ' The first answer is the first picture; each further one is fetched anew.
                     nextFrame = Function()
                                     Try
-                                        Using picture As WebResponse = Fetch(url)
+                                        Using picture As WebResponse = If(answer, Fetch(url))
+                                            answer = Nothing
                                             Return ReadUntil(OpenStream(picture), Nothing)
                                         End Using
                                     Catch ex As Exception
