@@ -99,7 +99,7 @@ Partial Friend Class Form1
             VideoCompressorName = AxVideoCap1.GetVideoCompressorName(CShort(i))
             cboVideoCompressor.Items.Add(VideoCompressorName)
             'Set default for compress video file is DIVX
-            If ((VideoCompressorName.Substring(0, 4) = "DivX") And Not VideoCompressorHasDivX) Then
+            If ((VideoCompressorName.StartsWith("DivX")) And Not VideoCompressorHasDivX) Then
                 cboVideoCompressor.SelectedIndex = i
                 VideoCompressorHasDivX = True
             End If
@@ -121,7 +121,7 @@ Partial Friend Class Form1
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         SaveFileDialog1.Filter = "JPEG File (*.jpg)|*.jpg"
 
-        SaveFileDialog1.ShowDialog()
+        If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then Exit Sub
         ' 90 is the JPEG quality passed to the control.
         AxVideoCap1.SnapShotJPEG(SaveFileDialog1.FileName, 90)
     End Sub
@@ -136,7 +136,7 @@ Partial Friend Class Form1
         AxVideoCap1.UseMp4EncoderPlugin = False
         SaveFileDialog1.Filter = "AVI File (*.avi)|*.avi"
 
-        SaveFileDialog1.ShowDialog()
+        If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then Exit Sub
         AxVideoCap1.CaptureFileName = SaveFileDialog1.FileName
         AxVideoCap1.PreviewCaptureAudio = chkpreviewaudio.Checked
         Dim result As Integer
@@ -246,7 +246,7 @@ exitloop:
         AxVideoCap1.Mp4Videobitrate = 4600000
         SaveFileDialog1.Filter = "MP4 File (*.mp4)|*.mp4"
 
-        SaveFileDialog1.ShowDialog()
+        If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then Exit Sub
         AxVideoCap1.CaptureFileName = SaveFileDialog1.FileName
         AxVideoCap1.PreviewCaptureAudio = chkpreviewaudio.Checked
         Dim result As Integer

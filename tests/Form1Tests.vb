@@ -86,10 +86,23 @@ Public Class Form1Tests
         Assert.True(CInt(found(3)) > 3)
     End Sub
 
-    <Fact>
-    Public Sub Capture_with_the_save_dialog_cancelled_says_so()
-        Start(m_Form.Button2, "/mjpg/video.mjpg", Nothing)
-        Assert.Equal({"Capture Filename empty"}, m_Messages)
+    ' Snapshot, AVI and MP4 share one save dialog: a cancel there saves and records nothing.
+    <Theory>
+    <InlineData("Button1")>
+    <InlineData("Button2")>
+    <InlineData("Button4")>
+    Public Sub Cancelled_save_dialog_leaves_the_last_file_alone(ByVal button As String)
+        Start(m_Form.Command1, "/mjpg/video.mjpg")
+        WaitUntil(Function() m_Form.AxVideoCap1.Image IsNot Nothing)
+        Dim file As String = TempFile(".jpg")
+        Click(m_Form.Button1, file)
+        Dim saved As Byte() = IO.File.ReadAllBytes(file)
+        Pause(300)
+        Click(CType(m_Form.Controls(button), Button), Nothing)
+        Pause(1000)
+        m_Form.Command2.PerformClick()
+        Assert.Equal(saved, IO.File.ReadAllBytes(file))
+        Assert.Empty(m_Messages)
     End Sub
 
     <Fact>
