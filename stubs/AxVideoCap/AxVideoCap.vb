@@ -157,7 +157,7 @@ Namespace AxVIDEOCAPLib
         End Sub
 
         Public Sub SnapShotJPEG(ByVal fileName As String, ByVal quality As Integer)
-            If Image Is Nothing OrElse fileName = "" Then Return
+            If Image Is Nothing Then Return
             Dim settings As New EncoderParameters(1)
             settings.Param(0) = New EncoderParameter(Imaging.Encoder.Quality, CLng(quality))
             Image.Save(fileName, Array.Find(ImageCodecInfo.GetImageEncoders(), Function(codec) codec.FormatID = ImageFormat.Jpeg.Guid), settings)
