@@ -30,7 +30,6 @@ Partial Friend Class Form1
         InitializeComponent()
     End Sub
 
-#Disable Warning BC42105 ' Function doesn't return a value on all code paths
     Public Shared Property DefInstance() As Form1
         Get
             If m_vb6FormDefInstance Is Nothing OrElse m_vb6FormDefInstance.IsDisposed Then
@@ -46,7 +45,6 @@ Partial Friend Class Form1
             m_vb6FormDefInstance = value
         End Set
     End Property
-#Enable Warning BC42105 ' Function doesn't return a value on all code paths
 
     Private Sub Command1_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Command1.Click
         AxVideoCap1.StopIPCamera()
