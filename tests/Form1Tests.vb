@@ -6,6 +6,9 @@ Public Class Form1Tests
     Private ReadOnly m_Form As New Form1()
     ' What the message boxes said, in order.
     Private ReadOnly m_Messages As New List(Of String)
+    ' The files a test saves, in a folder of its own: the save dialog lists the last file's folder, and
+    ' Mono's dialog can deadlock when closed while it still makes thumbnails of many pictures there.
+    Private ReadOnly m_Folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())).FullName
 
     Public Sub New(ByVal cameras As Cameras)
         m_Cameras = cameras
@@ -14,6 +17,7 @@ Public Class Form1Tests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         m_Form.Dispose()
+        Directory.Delete(m_Folder, True)
     End Sub
 
     <Fact>
@@ -192,8 +196,8 @@ Public Class Form1Tests
         Return m_Form.Controls(name).Text
     End Function
 
-    Private Shared Function TempFile(ByVal extension As String) As String
-        Return Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & extension)
+    Private Function TempFile(ByVal extension As String) As String
+        Return Path.Combine(m_Folder, Guid.NewGuid().ToString() & extension)
     End Function
 
     ' The codec, width, height and frame count of a video file's picture, as ffprobe reads them.
